@@ -1,0 +1,394 @@
+using System;
+using System.Collections.Generic;
+using System.Runtime.InteropServices;
+using System.Xml;
+
+namespace XmlCF
+{
+	public class Template
+	{
+		private string _cameraBrand = "";
+
+		private string _cameraModel = "";
+
+		private string _imageUrl = "";
+
+		private string _imagePreUrl = "";
+
+		private bool _isMjpeg;
+
+		private string _pUp = "";
+
+		private string _pDown = "";
+
+		private string _pLeft = "";
+
+		private string _pRight = "";
+
+		private string _pZp = "";
+
+		private string _pZm = "";
+
+		public string CameraBrand
+		{
+			get
+			{
+				return _cameraBrand;
+			}
+			set
+			{
+				_cameraBrand = value;
+			}
+		}
+
+		public string CameraModel
+		{
+			get
+			{
+				return _cameraModel;
+			}
+			set
+			{
+				_cameraModel = value;
+			}
+		}
+
+		public string ImageUrl
+		{
+			get
+			{
+				return _imageUrl;
+			}
+			set
+			{
+				_imageUrl = value;
+			}
+		}
+
+		public string ImagePreUrl
+		{
+			get
+			{
+				return _imagePreUrl;
+			}
+			set
+			{
+				_imagePreUrl = value;
+			}
+		}
+
+		public string pUp
+		{
+			get
+			{
+				return _pUp;
+			}
+			set
+			{
+				_pUp = value;
+			}
+		}
+
+		public string pDown
+		{
+			get
+			{
+				return _pDown;
+			}
+			set
+			{
+				_pDown = value;
+			}
+		}
+
+		public string pLeft
+		{
+			get
+			{
+				return _pLeft;
+			}
+			set
+			{
+				_pLeft = value;
+			}
+		}
+
+		public string pRight
+		{
+			get
+			{
+				return _pRight;
+			}
+			set
+			{
+				_pRight = value;
+			}
+		}
+
+		public string pZoomP
+		{
+			get
+			{
+				return _pZp;
+			}
+			set
+			{
+				_pZp = value;
+			}
+		}
+
+		public string pZoomM
+		{
+			get
+			{
+				return _pZm;
+			}
+			set
+			{
+				_pZm = value;
+			}
+		}
+
+		public bool isMjpeg
+		{
+			get
+			{
+				return _isMjpeg;
+			}
+			set
+			{
+				_isMjpeg = value;
+			}
+		}
+	}
+
+	public class Camera
+	{
+		private bool _doAuth;
+
+		private Template _cameraTemplate = new Template();
+
+		private string _cameraIP = "";
+
+		private int _cameraPort = 80;
+
+		private int _cameraNumber = 1;
+
+		private string _username = "";
+
+		private string _password = "";
+
+		public Template CameraTemplate
+		{
+			get
+			{
+				return _cameraTemplate;
+			}
+			set
+			{
+				_cameraTemplate = value;
+			}
+		}
+
+		public string CameraIP
+		{
+			get
+			{
+				return _cameraIP;
+			}
+			set
+			{
+				_cameraIP = value;
+			}
+		}
+
+		public int CameraPort
+		{
+			get
+			{
+				return _cameraPort;
+			}
+			set
+			{
+				_cameraPort = value;
+			}
+		}
+
+		public int CameraNumber
+		{
+			get
+			{
+				return _cameraNumber;
+			}
+			set
+			{
+				_cameraNumber = value;
+			}
+		}
+
+		public string Username
+		{
+			get
+			{
+				return _username;
+			}
+			set
+			{
+				_username = value;
+			}
+		}
+
+		public string Password
+		{
+			get
+			{
+				return _password;
+			}
+			set
+			{
+				_password = value;
+			}
+		}
+
+		public bool doAuth
+		{
+			get
+			{
+				return _doAuth;
+			}
+			set
+			{
+				_doAuth = value;
+			}
+		}
+	}
+
+	public static class XMLTemplate
+	{
+		[DllImport("CommonCF.dll")]
+		public static extern unsafe bool AsciiToUnicode(char* instr, char* outstr);
+
+		public static unsafe string AsciiToUnicode2(string inputString)
+		{
+			char[] array = (inputString + '\0').ToCharArray();
+			int bufferSize = Math.Max(1024, array.Length * sizeof(char));
+			IntPtr intPtr = Marshal.AllocHGlobal(bufferSize);
+			IntPtr intPtr2 = Marshal.AllocHGlobal(bufferSize);
+			Marshal.Copy(array, 0, intPtr, array.Length);
+			AsciiToUnicode((char*)intPtr.ToPointer(), (char*)intPtr2.ToPointer());
+			string result = new string((char*)intPtr2.ToPointer());
+			Marshal.FreeHGlobal(intPtr2);
+			Marshal.FreeHGlobal(intPtr);
+			return result;
+		}
+
+		public static Dictionary<int, Template> ReadXmlFile(string filename)
+		{
+			XmlTextReader xmlTextReader = new XmlTextReader(filename);
+			xmlTextReader.XmlResolver = null;
+			Dictionary<int, Template> dictionary = new Dictionary<int, Template>();
+			string text = "";
+			string text2 = "";
+			string text3 = "";
+			string text4 = "";
+			bool isMjpeg = false;
+			string pUp = "";
+			string pDown = "";
+			string pLeft = "";
+			string pRight = "";
+			string pZp = "";
+			string pZm = "";
+			bool flag = false;
+			int num = 0;
+			while (xmlTextReader.Read())
+			{
+				if (xmlTextReader.NodeType != XmlNodeType.Element)
+				{
+					continue;
+				}
+				if (xmlTextReader.Name.ToLower() == "camerabrand")
+				{
+					text = xmlTextReader.ReadString().ToLower();
+				}
+				if (xmlTextReader.Name.ToLower() == "cameramodel")
+				{
+					text2 = xmlTextReader.ReadString().ToLower();
+				}
+				if (xmlTextReader.Name.ToLower() == "imageurl")
+				{
+					text3 = xmlTextReader.ReadString();
+					isMjpeg = false;
+				}
+				if (xmlTextReader.Name.ToLower() == "preimageurl")
+				{
+					text4 = xmlTextReader.ReadString();
+				}
+				if (xmlTextReader.Name.ToLower() == "mjpegurl")
+				{
+					text3 = xmlTextReader.ReadString();
+					isMjpeg = true;
+				}
+				if (xmlTextReader.Name.ToLower() == "ptz_up")
+				{
+					pUp = xmlTextReader.ReadString();
+				}
+				if (xmlTextReader.Name.ToLower() == "ptz_down")
+				{
+					pDown = xmlTextReader.ReadString();
+				}
+				if (xmlTextReader.Name.ToLower() == "ptz_left")
+				{
+					pLeft = xmlTextReader.ReadString();
+				}
+				if (xmlTextReader.Name.ToLower() == "ptz_right")
+				{
+					pRight = xmlTextReader.ReadString();
+				}
+				if (xmlTextReader.Name.ToLower() == "ptz_zoomin")
+				{
+					pZp = xmlTextReader.ReadString();
+				}
+				if (xmlTextReader.Name.ToLower() == "ptz_zoomout")
+				{
+					pZm = xmlTextReader.ReadString();
+				}
+				if (xmlTextReader.Name.ToLower().Contains("id_") && text != "")
+				{
+					flag = true;
+				}
+				if (flag)
+				{
+					num++;
+					Template value = new Template
+					{
+						CameraBrand = text,
+						CameraModel = text2,
+						ImageUrl = text3,
+						ImagePreUrl = text4,
+						isMjpeg = isMjpeg,
+						pUp = pUp,
+						pDown = pDown,
+						pLeft = pLeft,
+						pRight = pRight,
+						pZoomP = pZp,
+						pZoomM = pZm
+					};
+					dictionary.Add(num, value);
+					text = "";
+					text2 = "";
+					text3 = "";
+					text4 = "";
+					pUp = "";
+					pDown = "";
+					pLeft = "";
+					pRight = "";
+					pZp = "";
+					pZm = "";
+					flag = false;
+				}
+			}
+			xmlTextReader.Close();
+			return dictionary;
+		}
+	}
+}
