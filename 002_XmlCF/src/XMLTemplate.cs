@@ -284,7 +284,7 @@ namespace XmlCF
 
 		public static Dictionary<int, Template> ReadXmlFile(string filename)
 		{
-			XmlTextReader xmlTextReader = new XmlTextReader(filename);
+			using XmlTextReader xmlTextReader = new XmlTextReader(filename);
 			xmlTextReader.XmlResolver = null;
 			Dictionary<int, Template> dictionary = new Dictionary<int, Template>();
 			string text = "";

@@ -27,6 +27,16 @@ namespace XmlCF.Tests
 		}
 
 		[Fact]
+		public void ReadXmlFileReleasesAMalformedFile()
+		{
+			string filename = Path.GetTempFileName();
+			File.WriteAllText(filename, "<cameras><camera><CameraBrand>AXIS</CameraBrand>");
+			Assert.Throws<System.Xml.XmlException>(() => XMLTemplate.ReadXmlFile(filename));
+			File.Open(filename, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Dispose();
+			File.Delete(filename);
+		}
+
+		[Fact]
 		public void AsciiToUnicode2DecodesUtf8Bytes()
 		{
 			Assert.Equal("plain text", XMLTemplate.AsciiToUnicode2("plain text"));
