@@ -286,11 +286,11 @@ namespace XmlCF
 		{
 			using XmlTextReader xmlTextReader = new XmlTextReader(filename);
 			xmlTextReader.XmlResolver = null;
-			Dictionary<int, Template> dictionary = new Dictionary<int, Template>();
-			string text = "";
-			string text2 = "";
-			string text3 = "";
-			string text4 = "";
+			Dictionary<int, Template> templates = new Dictionary<int, Template>();
+			string cameraBrand = "";
+			string cameraModel = "";
+			string imageUrl = "";
+			string imagePreUrl = "";
 			bool isMjpeg = false;
 			string pUp = "";
 			string pDown = "";
@@ -298,8 +298,8 @@ namespace XmlCF
 			string pRight = "";
 			string pZp = "";
 			string pZm = "";
-			bool flag = false;
-			int num = 0;
+			bool recordComplete = false;
+			int templateNumber = 0;
 			while (xmlTextReader.Read())
 			{
 				if (xmlTextReader.NodeType != XmlNodeType.Element)
@@ -308,24 +308,24 @@ namespace XmlCF
 				}
 				if (xmlTextReader.Name.ToLower() == "camerabrand")
 				{
-					text = xmlTextReader.ReadString().ToLower();
+					cameraBrand = xmlTextReader.ReadString().ToLower();
 				}
 				if (xmlTextReader.Name.ToLower() == "cameramodel")
 				{
-					text2 = xmlTextReader.ReadString().ToLower();
+					cameraModel = xmlTextReader.ReadString().ToLower();
 				}
 				if (xmlTextReader.Name.ToLower() == "imageurl")
 				{
-					text3 = xmlTextReader.ReadString();
+					imageUrl = xmlTextReader.ReadString();
 					isMjpeg = false;
 				}
 				if (xmlTextReader.Name.ToLower() == "preimageurl")
 				{
-					text4 = xmlTextReader.ReadString();
+					imagePreUrl = xmlTextReader.ReadString();
 				}
 				if (xmlTextReader.Name.ToLower() == "mjpegurl")
 				{
-					text3 = xmlTextReader.ReadString();
+					imageUrl = xmlTextReader.ReadString();
 					isMjpeg = true;
 				}
 				if (xmlTextReader.Name.ToLower() == "ptz_up")
@@ -352,19 +352,19 @@ namespace XmlCF
 				{
 					pZm = xmlTextReader.ReadString();
 				}
-				if (xmlTextReader.Name.ToLower().Contains("id_") && text != "")
+				if (xmlTextReader.Name.ToLower().Contains("id_") && cameraBrand != "")
 				{
-					flag = true;
+					recordComplete = true;
 				}
-				if (flag)
+				if (recordComplete)
 				{
-					num++;
-					Template value = new Template
+					templateNumber++;
+					templates.Add(templateNumber, new Template
 					{
-						CameraBrand = text,
-						CameraModel = text2,
-						ImageUrl = text3,
-						ImagePreUrl = text4,
+						CameraBrand = cameraBrand,
+						CameraModel = cameraModel,
+						ImageUrl = imageUrl,
+						ImagePreUrl = imagePreUrl,
 						isMjpeg = isMjpeg,
 						pUp = pUp,
 						pDown = pDown,
@@ -372,23 +372,22 @@ namespace XmlCF
 						pRight = pRight,
 						pZoomP = pZp,
 						pZoomM = pZm
-					};
-					dictionary.Add(num, value);
-					text = "";
-					text2 = "";
-					text3 = "";
-					text4 = "";
+					});
+					cameraBrand = "";
+					cameraModel = "";
+					imageUrl = "";
+					imagePreUrl = "";
 					pUp = "";
 					pDown = "";
 					pLeft = "";
 					pRight = "";
 					pZp = "";
 					pZm = "";
-					flag = false;
+					recordComplete = false;
 				}
 			}
 			xmlTextReader.Close();
-			return dictionary;
+			return templates;
 		}
 	}
 }
