@@ -270,15 +270,15 @@ namespace XmlCF
 
 		public static unsafe string AsciiToUnicode2(string inputString)
 		{
-			char[] array = (inputString + '\0').ToCharArray();
-			int bufferSize = Math.Max(1024, array.Length * sizeof(char));
-			IntPtr intPtr = Marshal.AllocHGlobal(bufferSize);
-			IntPtr intPtr2 = Marshal.AllocHGlobal(bufferSize);
-			Marshal.Copy(array, 0, intPtr, array.Length);
-			AsciiToUnicode((char*)intPtr.ToPointer(), (char*)intPtr2.ToPointer());
-			string result = new string((char*)intPtr2.ToPointer());
-			Marshal.FreeHGlobal(intPtr2);
-			Marshal.FreeHGlobal(intPtr);
+			char[] chars = (inputString + '\0').ToCharArray();
+			int bufferSize = Math.Max(1024, chars.Length * sizeof(char));
+			IntPtr inputBuffer = Marshal.AllocHGlobal(bufferSize);
+			IntPtr outputBuffer = Marshal.AllocHGlobal(bufferSize);
+			Marshal.Copy(chars, 0, inputBuffer, chars.Length);
+			AsciiToUnicode((char*)inputBuffer.ToPointer(), (char*)outputBuffer.ToPointer());
+			string result = new string((char*)outputBuffer.ToPointer());
+			Marshal.FreeHGlobal(outputBuffer);
+			Marshal.FreeHGlobal(inputBuffer);
 			return result;
 		}
 
